@@ -60,7 +60,7 @@ L0:
     Private Sub CheckDataClient()
         If DataClient Is Nothing Then Err.Raise(5, , "Session is not opened")
     End Sub
-    Public Function GetRemoteFileLen(ByVal PathCode As String, ByVal SourceFName As String, ByVal FileLen As Int64) As Boolean
+    Public Function GetRemoteFileLen(ByVal PathCode As String, ByVal SourceFName As String, ByRef FileLen As Int64) As Boolean
         Dim errMsg As String = ""
         CheckDataClient()
         Dim s As Int64
