@@ -28,7 +28,7 @@ Public Class Start
         Return ret
     End Function
     Private Sub parseParameters(ByVal CmdLine As String)
-        Dim p1 = CmdLine.IndexOf(".exe")
+        Dim p1 = CmdLine.IndexOf(".exe", StringComparison.OrdinalIgnoreCase)
         Dim p2 = CmdLine.IndexOf("[")
         If (p2 > 0 And p2 < p1) Then p1 = p2
 

@@ -46,7 +46,7 @@ Module Utiles
     Public Function GetFileExtension(ByVal Path As String) As String
         Dim k As Integer
         k = InStrRev(Path, ".", , CompareMethod.Text)
-        If k < 0 Then k = 0
+        If k <= InStrRev(Path, "\") Or k <= InStrRev(Path, "/") Then k = Len(Path)
         GetFileExtension = Mid(Path, k + 1)
     End Function
 

@@ -15,6 +15,7 @@ Public Class StartTests
         Assert.Equal("http://server:8080/DESA", ServerLocation("""C:\Users\u\Desktop\Start.server(8080)(DESA).exe"""))
         Assert.Equal("(local server)/PROD", ServerLocation("/home/u/Start.local server.exe"))
         Assert.Equal("http://www.servidor.example/PROD", ServerLocation("/home/u/Start.exe"))
+        Assert.Equal("http://LOCALHOST:8080/PROD", ServerLocation("C:\Users\u\Desktop\START.LOCALHOST(8080).EXE"))
     End Sub
 
     <Fact>
