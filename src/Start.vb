@@ -139,7 +139,7 @@ Public Class Start
         End
     End Sub
 
-    Private Sub ProgressFormClass_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
+    Private Sub Start_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
         If (e.KeyCode = Keys.Escape Or e.KeyCode = Keys.Cancel) Then
             DSConn.Cancel = True
         End If
