@@ -88,12 +88,10 @@ Module Utiles
 
     Public Function KillSafe(ByVal Path As String) As Boolean
         On Error Resume Next
-        Dim ex As Long
         If Len(Path) > 6 Then
             If My.Computer.FileSystem.FileExists(Path) Then
                 Kill(Path)
-                ex = Err.Number
-                KillSafe = (ex = 0)
+                KillSafe = (Err.Number = 0)
                 Err.Clear()
             End If
         End If
