@@ -77,7 +77,7 @@ L0:
     End Function
     Public Sub RetrieveFile(ByVal PathCode As String, ByVal SourceFName As String, ByVal DestPath As String)
         CheckDataClient()
-        Dim doDel As Boolean = False
+        Dim RetrievedOK As Boolean = False
         Dim DestFname As String = ""
         Dim sw As FileStream = Nothing
         Dim rate As String = ""
@@ -139,7 +139,7 @@ L0:
             sw.Close()
             sw.Dispose()
             sw = Nothing
-            doDel = True
+            RetrievedOK = True
 
             LogUtil.Log("Retrieved OK ", rate)
         Finally
@@ -147,7 +147,7 @@ L0:
                 sw.Close()
                 sw.Dispose()
             End If
-            If Not doDel Then KillSafe(DestFname)
+            If Not RetrievedOK Then KillSafe(DestFname)
         End Try
     End Sub
 
